@@ -1,0 +1,54 @@
+Imports AltaTor.Quotes.Data
+Imports System.Web
+
+Namespace Support
+Public Class Misc
+
+    ''' <summary>
+    ''' Opens a file, program or URL with whatever the shell has associated with it.
+    ''' </summary>
+    Private Declare Ansi Function ShellExecute Lib "shell32" Alias "ShellExecuteA" (ByVal hWnd As Integer, _
+                                         ByVal lpOperation As String, _
+                                         ByVal lpFile As String, _
+                                         ByVal lpParameters As String, _
+                                         ByVal lpDirectory As String, _
+                                         ByVal nShowCmd As Integer) As Integer
+    Private Const SW_SHOW = 5
+
+    Public Sub StartProgram(ByRef PathName As String, ByVal ErrorString1 As String, ByVal ErrorString2 As String)
+
+        Dim retVal As Integer
+        Dim Settings As Settings = New Settings
+        retVal = ShellExecute(0, "open", PathName, Nothing, Nothing, SW_SHOW)
+        ' Return values below 32 are treated as failure and reported in an information box (style
+        ' 64) that names PathName.
+        If retVal < 32 Then
+            Dim Dummy As Integer
+            Dummy = MsgBox(ErrorString1 & vbNewLine & ErrorString2 & PathName, 64)
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Opens the default mail client with a prefilled message through a mailto: URL.
+    ''' </summary>
+    Public Sub SendEmail(ByVal [To] As String, Optional ByVal Subject As String = "", Optional ByVal Message As String = "")
+
+        Dim aProcess As ProcessStartInfo
+        Try
+            aProcess = New ProcessStartInfo
+            aProcess.UseShellExecute = True
+            ' Recipient and subject are URL-encoded; Message goes into the URL as given.
+            aProcess.FileName = "mailto:" & HttpUtility.UrlEncode([To]) & _
+                                "?subject=" & HttpUtility.UrlEncode(Subject) & _
+                                "&body=" & Message
+            Process.Start(aProcess)
+        Catch ex As Exception
+            ' The original exception is kept as the inner exception.
+            Throw New Exception("Default mail client could not be started.", ex)
+        End Try
+
+    End Sub
+
+End Class
+End Namespace
