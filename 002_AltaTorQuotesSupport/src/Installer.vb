@@ -89,12 +89,12 @@ Imports AltaTor.Quotes.Data
             Dim outlook As Boolean
             outlook = (Context.Parameters("Outlook") = "1")
             If outlook Then
-                signature.Add(Data.Signature.eMailerType.emtOutlook, html, plained, "")
+                signature.Add(Data.Signature.eMailerType.OUTLOOK, html, plained, "")
             End If
             Dim outlookexpress As Boolean
             outlookexpress = (Context.Parameters("OutlookExpress") = "1")
             If outlookexpress Then
-                signature.Add(Data.Signature.eMailerType.emtOutlookExpress, html, plained, "")
+                signature.Add(Data.Signature.eMailerType.OUTLOOKEXPRESS, html, plained, "")
             End If
         Catch ex As Exception
             ' Errors are only shown, so a failure here never stops the install.
