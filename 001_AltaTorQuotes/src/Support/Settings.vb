@@ -158,6 +158,7 @@ Namespace Support
             Dim Result As Integer
             If Len(Value) = 0 Then
                 Delete(Name)
+                Exit Sub
             End If
             ' Save writes through mQuotesHandle, so the value goes to whichever key that handle
             ' points to at the time of the call.
