@@ -12,6 +12,10 @@ Public MustInherit Class RegistryTest
     Private Shared ReadOnly Keys() As String = {"Software\Quotes", "Software\Microsoft", "Identities"}
     Private ReadOnly mSaved As String = Path.Combine(Path.GetTempPath(), "registry-" & Guid.NewGuid.ToString)
     Private ReadOnly mMade As New List(Of String)
+    Private mAnswer As Process
+    Protected Const COutlookProfile As String = "Software\Microsoft\Windows NT\CurrentVersion\Windows Messaging Subsystem\Profiles\Outlook\0a0d020000000000c000000000000046"
+    Protected Const COutlookExpress As String = "Identities\{1}\Software\Microsoft\Outlook Express\5.0"
+    Protected Shared ReadOnly SignatureFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Quotes", "Signatures")
 
     ''' <summary>
     ''' Mono gives the test runner's domain its folder without the closing separator that a
@@ -30,6 +34,7 @@ Public MustInherit Class RegistryTest
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If mAnswer IsNot Nothing AndAlso Not mAnswer.HasExited Then mAnswer.Kill()
         For Each Made As String In mMade
             If Directory.Exists(Made) Then Directory.Delete(Made, True)
             If File.Exists(Made) Then File.Delete(Made)
@@ -49,9 +54,55 @@ Public MustInherit Class RegistryTest
         Return FullName
     End Function
 
+    ''' <summary>
+    ''' Creates a folder; the top-most one that it had to create is deleted after the test.
+    ''' </summary>
+    Protected Function Created(ByVal Folder As String) As String
+        Dim Missing As String = Folder
+        While Not Directory.Exists(Path.GetDirectoryName(Missing))
+            Missing = Path.GetDirectoryName(Missing)
+        End While
+        If Not Directory.Exists(Missing) Then Made(Missing)
+        Directory.CreateDirectory(Folder)
+        Return Folder
+    End Function
+
+    ''' <summary>
+    ''' Answers the next message box with the keys given, as a person at the display would.
+    ''' </summary>
+    Protected Sub Answer(ByVal Keys As String)
+        mAnswer = Process.Start("xdotool", "search --sync --onlyvisible --name .* sleep 0.5 windowfocus key " & Keys)
+    End Sub
+
+    ''' <summary>
+    ''' Whether a message box was shown and answered since Answer.
+    ''' </summary>
+    Protected Function Answered() As Boolean
+        Return mAnswer.WaitForExit(10000) AndAlso mAnswer.ExitCode = 0
+    End Function
+
     Protected Shared Function ProgramFolder(ByVal Name As String) As String
         Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Name)
     End Function
+
+    ''' <summary>
+    ''' What Outlook leaves: the AppData shell folder and a mail profile. Returns Outlook's
+    ''' signatures folder.
+    ''' </summary>
+    Protected Function SeedOutlook() As String
+        Dim AppData As String = Made(Path.Combine(Path.GetTempPath(), "appdata-" & Guid.NewGuid.ToString))
+        Seed("Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "AppData", AppData)
+        Seed(COutlookProfile, Nothing, Nothing)
+        Return Path.Combine(AppData, "Microsoft", "Signatures")
+    End Function
+
+    ''' <summary>
+    ''' What Outlook Express leaves: the default identity and its signatures key.
+    ''' </summary>
+    Protected Shared Sub SeedOutlookExpress()
+        Seed("Identities", "Default User ID", "{1}")
+        Seed(COutlookExpress & "\signatures", Nothing, Nothing)
+    End Sub
 
     ''' <summary>
     ''' Writes a value as the mail program or Windows would have left it.

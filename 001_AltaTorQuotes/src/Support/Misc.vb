@@ -19,7 +19,8 @@ Public Class Misc
 
         Dim retVal As Integer
         Dim Settings As Settings = New Settings
-        retVal = ShellExecute(0, "open", PathName, Nothing, Nothing, SW_SHOW)
+        ' Empty strings, not Nothing: Mono's marshalling of a Declare's String fails on Nothing.
+        retVal = ShellExecute(0, "open", PathName, "", "", SW_SHOW)
         ' Return values below 32 are treated as failure and reported in an information box (style
         ' 64) that names PathName.
         If retVal < 32 Then
