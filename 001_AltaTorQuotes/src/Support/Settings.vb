@@ -295,15 +295,17 @@ Namespace Support
             OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Identities\" & DefaultSig & "\Software\Microsoft\Outlook Express\5.0", NewHandle)
             Lresult = RegSetValueEx(NewHandle, "Signature Flags", 0, REG_DWORD, Chr(1), 4)
             OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Identities\" & DefaultSig & "\Software\Microsoft\Outlook Express\5.0\signatures", mQuotesHandle)
+            ' The identity is kept apart, because DefaultSig now takes the signature's number.
+            Dim Identity As String = DefaultSig
             DefaultSig = Read("Default Signature")
             If DefaultSig = "" Then
                 ' Without a default signature, "00000000" is used and stored. Its key is created
                 ' so that the OpenSubKey call on the same path below returns a key.
                 DefaultSig = "00000000"
                 Save("Default Signature", DefaultSig)
-                Lresult = RegCreateKey(-2147483647, "Identities\" & DefaultSig & "\Software\Microsoft\Outlook Express\5.0\signatures\" & DefaultSig, mQuotesHandle)
+                Lresult = RegCreateKey(-2147483647, "Identities\" & Identity & "\Software\Microsoft\Outlook Express\5.0\signatures\" & DefaultSig, mQuotesHandle)
             End If
-            KeySignature = Registry.CurrentUser.OpenSubKey("Identities\" & DefaultSig & "\Software\Microsoft\Outlook Express\5.0\signatures\" & DefaultSig, True)
+            KeySignature = Registry.CurrentUser.OpenSubKey("Identities\" & Identity & "\Software\Microsoft\Outlook Express\5.0\signatures\" & DefaultSig, True)
             KeySignature.SetValue("file", Filename)
             KeySignature.SetValue("name", "Quotes signature")
             KeySignature.SetValue("text", "")
