@@ -223,14 +223,17 @@ static void save_values(const char *key, values_t values)
     free(path);
 }
 
+static void free_value(value_t *v)
+{
+    free(v->name);
+    free(v->type);
+    free(v->raw);
+}
+
 static void free_values(values_t values)
 {
     int i;
-    for (i = 0; i < values.count; i++) {
-        free(values.items[i].name);
-        free(values.items[i].type);
-        free(values.items[i].raw);
-    }
+    for (i = 0; i < values.count; i++) free_value(&values.items[i]);
     free(values.items);
 }
 
@@ -357,9 +360,7 @@ int RegDeleteValueA(int hKey, const char *lpValueName)
     values = load_values(key);
     at = find_value(values, lpValueName);
     if (at >= 0) {
-        free(values.items[at].name);
-        free(values.items[at].type);
-        free(values.items[at].raw);
+        free_value(&values.items[at]);
         memmove(values.items + at, values.items + at + 1, (values.count - at - 1) * sizeof(value_t));
         values.count--;
         save_values(key, values);

@@ -117,7 +117,7 @@ Public Class SignatureTests
 
     <Fact>
     Public Sub ThunderbirdGetsThePrefsAndRemoveTakesThemOut()
-        Dim UserJs As String = Path.Combine(Created(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Thunderbird", "Profiles", "quotes.default")), "user.js")
+        Dim UserJs As String = ThunderbirdUserJs()
         mSignature.Add(MailerType.THUNDERBIRD, mHtm, mTxt, CQuote)
         Dim Prefs As String = File.ReadAllText(UserJs)
         Assert.Contains("user_pref(""mail.identity.id1.attach_signature"", true);", Prefs)
@@ -130,10 +130,17 @@ Public Class SignatureTests
 
     <Fact>
     Public Sub RemovingAThunderbirdSignatureKeepsTheOtherPrefs()
-        Dim UserJs As String = Path.Combine(Created(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Thunderbird", "Profiles", "quotes.default")), "user.js")
+        Dim UserJs As String = ThunderbirdUserJs()
         File.WriteAllText(UserJs, "user_pref(""mail.check_new_mail"", true);")
         mSignature.Add(MailerType.THUNDERBIRD, mHtm, mTxt, CQuote)
         mSignature.Remove(1)
         Assert.Equal("user_pref(""mail.check_new_mail"", true);", File.ReadAllText(UserJs))
     End Sub
+
+    ''' <summary>
+    ''' Makes the Thunderbird profile that the hook looks for and returns its user.js.
+    ''' </summary>
+    Private Function ThunderbirdUserJs() As String
+        Return Path.Combine(Created(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Thunderbird", "Profiles", "quotes.default")), "user.js")
+    End Function
 End Class
