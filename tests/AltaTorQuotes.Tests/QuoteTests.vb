@@ -59,6 +59,16 @@ Public Class QuoteTests
     End Sub
 
     <Fact>
+    Public Sub ReadWithRandomSelectDrawsFromTheFilesFolder()
+        mSettings.Save("RandomSelect", "true")
+        Dim DataFile As String = ""
+        Dim Position As Integer
+        Dim Quote As String = mQuotes.Read(DataFile, Position)
+        Assert.Contains(DataFile, New String() {ProgramFolder("files\extra.txt"), ProgramFolder("files\wisdom.txt")})
+        Assert.Equal(File.ReadAllLines(DataFile)(Position - 1), Quote)
+    End Sub
+
+    <Fact>
     Public Sub ReadDropsRegisteredFilesThatAreGoneOrOutsideTheFilesFolder()
         mSettings.Save("QuoteFile1", ProgramFolder("files/gone.txt"))
         mSettings.Save("QuoteFile2", Path.GetTempFileName())
@@ -71,8 +81,8 @@ Public Class QuoteTests
     <Fact>
     Public Sub FileNamesListsTheFilesFolderAndFileCountTheRegisteredFiles()
         Dim Names As List(Of String) = mQuotes.FileNames.Cast(Of String).ToList
-        Assert.Equal(2, Names.Count)
-        Assert.Contains(Names, Function(Name) Name.EndsWith("extra.txt"))
+        Names.Sort()
+        Assert.Equal(New String() {"extra.txt", "wisdom.txt"}, Names)
         mSettings.Save("QuoteFile1", mFile)
         mSettings.Save("QuoteFile2", ProgramFolder("files/wisdom.txt"))
         Assert.Equal(2, mQuotes.FileCount)

@@ -85,7 +85,7 @@ Public Class SignatureTests
     <Fact>
     Public Sub OutlookGetsQOutlookFilesNamedInEveryProfile()
         Dim OutlookFolder As String = SeedOutlook()
-        mSignature.Add(MailerType.OUTLOOK, mHtm, mTxt, CQuote)
+        Assert.Equal(1, mSignature.Add(MailerType.OUTLOOK, mHtm, mTxt, CQuote))
         Assert.Equal("Hi" & vbCrLf & "Be kind" & vbCrLf & "Anon", File.ReadAllText(Path.Combine(OutlookFolder, "QOutlook.TXT")))
         Assert.Equal("QOutlook", Stored(COutlookProfile, "001E0361"))
         Assert.True(mSignature.Exists("QOutlook"))
@@ -95,8 +95,8 @@ Public Class SignatureTests
     Public Sub RemoveLeavesTheFilesOfOutlooksOwnSignatures()
         Dim Own As String = Path.Combine(Created(SeedOutlook()), "Mine.txt")
         File.WriteAllText(Own, "Regards")
-        mSignature.Add(MailerType.OUTLOOK, mHtm, mTxt, CQuote)
-        Assert.Equal(1, mSignature.Count)
+        Assert.Equal(1, mSignature.Add(MailerType.OUTLOOK, mHtm, mTxt, CQuote))
+        Assert.Equal("Mine", mSignature.Name(1), ignoreCase:=True)
         mSignature.Remove(1)
         Assert.Equal(0, mSignature.Count)
         Assert.True(File.Exists(Own))
@@ -105,7 +105,7 @@ Public Class SignatureTests
     <Fact>
     Public Sub OutlookExpressGetsTheFilesAndItsIdentityKeys()
         SeedOutlookExpress()
-        mSignature.Add(MailerType.OUTLOOKEXPRESS, mHtm, mTxt, CQuote)
+        Assert.Equal(1, mSignature.Add(MailerType.OUTLOOKEXPRESS, mHtm, mTxt, CQuote))
         Assert.True(File.Exists(Path.Combine(SignatureFolder, "QOutlookExpress.HTM")))
         Assert.Equal(1, Stored(COutlookExpress, "Signature Flags"))
         Assert.Equal("00000000", Stored(COutlookExpress & "\signatures", "Default Signature"))
@@ -118,7 +118,7 @@ Public Class SignatureTests
     <Fact>
     Public Sub ThunderbirdGetsThePrefsAndRemoveTakesThemOut()
         Dim UserJs As String = ThunderbirdUserJs()
-        mSignature.Add(MailerType.THUNDERBIRD, mHtm, mTxt, CQuote)
+        Assert.Equal(1, mSignature.Add(MailerType.THUNDERBIRD, mHtm, mTxt, CQuote))
         Dim Prefs As String = File.ReadAllText(UserJs)
         Assert.Contains("user_pref(""mail.identity.id1.attach_signature"", true);", Prefs)
         Assert.Contains("QThunderbird.htm"");", Prefs)
@@ -137,10 +137,21 @@ Public Class SignatureTests
         Assert.Equal("user_pref(""mail.check_new_mail"", true);", File.ReadAllText(UserJs))
     End Sub
 
+    <Fact>
+    Public Sub RemoveAllTakesTheSignatureOutOfEveryThunderbirdProfile()
+        Dim UserJs() As String = {ThunderbirdUserJs("abc.default"), ThunderbirdUserJs("xyz.work")}
+        File.WriteAllText(UserJs(0), "user_pref(""mail.check_new_mail"", true);")
+        mSignature.Add(MailerType.THUNDERBIRD, mHtm, mTxt, CQuote)
+        mSignature.RemoveAll()
+        For Each Prefs As String In UserJs
+            Assert.False(File.Exists(Prefs) AndAlso File.ReadAllText(Prefs).Contains("mail.identity.id1.sig_file"))
+        Next
+    End Sub
+
     ''' <summary>
-    ''' Makes the Thunderbird profile that the hook looks for and returns its user.js.
+    ''' Makes a Thunderbird profile that the hook looks for and returns its user.js.
     ''' </summary>
-    Private Function ThunderbirdUserJs() As String
-        Return Path.Combine(Created(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Thunderbird", "Profiles", "quotes.default")), "user.js")
+    Private Function ThunderbirdUserJs(Optional ByVal Profile As String = "quotes.default") As String
+        Return Path.Combine(Created(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Thunderbird", "Profiles", Profile)), "user.js")
     End Function
 End Class

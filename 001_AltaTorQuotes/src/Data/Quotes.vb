@@ -197,9 +197,9 @@ NoQuoteError:
         Private Function FileNameExPath(ByVal fileName As String) As String
             On Error Resume Next
             ' InStrRev is 1-based, so removing that many characters drops everything up to and
-            ' including the last backslash. For example, "C:\a\b.txt" has its last "\" at position
+            ' including the last "\" or "/". For example, "C:\a\b.txt" has its last "\" at position
             ' 5 and becomes "b.txt".
-            Return fileName.Remove(0, InStrRev(fileName, "\"))
+            Return fileName.Remove(0, InStrRev(fileName.Replace("/", "\"), "\"))
         End Function
         ''' <summary>
         ''' On an error, returns the count reached so far, which is 0 if the file could not be

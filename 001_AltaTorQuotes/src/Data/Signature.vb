@@ -261,12 +261,13 @@ Public Class Signature
     End Function
 
     ''' <summary>
-    ''' Linear search over indices 1 to Count; the first match wins and 0 means not found.
+    ''' Linear search over indices 1 to Count, ignoring case as the registry does; the first match
+    ''' wins and 0 means not found.
     ''' </summary>
     Private Function Index(ByVal Name As String) As Integer
         Dim I As Integer
         For I = 1 To Count()
-            If (Me.Name(I) = Name) Then
+            If (LCase(Me.Name(I)) = LCase(Name)) Then
                 Index = I
                 Exit For
             End If
@@ -386,7 +387,8 @@ Public Class Signature
             ' ".htm" here and ".HTM" from SaveHelper name the same file on a case-insensitive
             ' Windows file system.
             Settings.SetThunderbirdSignature(Profile, FileName & ".htm")
-            Settings.Save(CSignaturesPath & "\" & SignatureName, CThunderbirdProfile, Profile)
+            ' Each profile is stored under the entry whose files are written for it.
+            Settings.Save(CSignaturesPath & "\" & FileNameExPath(FileName), CThunderbirdProfile, Profile)
             SaveHelper(FileName & "." & eSignatureType.HTM.ToString, eSignatureType.HTM, SignatureHTM, Quote)
             SaveHelper(FileName & "." & eSignatureType.RTF.ToString, eSignatureType.RTF, ConvertASCII2RTF(SignatureTXT, "tahoma", 0, 10), Quote)
             SaveHelper(FileName & "." & eSignatureType.TXT.ToString, eSignatureType.TXT, SignatureTXT, Quote)
@@ -438,12 +440,12 @@ Public Class Signature
     End Sub
 
     ''' <summary>
-    ''' "C:\Sigs\Contact.htm" gives "Contact"; only the last dot is cut off.
+    ''' "C:\Sigs\Contact.htm" and "/Sigs/Contact.htm" give "Contact"; only the last dot is cut off.
     ''' </summary>
     Private Function FileNameExPath(ByVal SignatureName As String) As String
         On Error Resume Next
         Dim Position As Integer
-        FileNameExPath = SignatureName.Remove(0, InStrRev(SignatureName, "\"))
+        FileNameExPath = SignatureName.Remove(0, InStrRev(SignatureName.Replace("/", "\"), "\"))
         Position = InStrRev(FileNameExPath, ".")
         ' With no dot, Position is 0 and Remove fails; On Error Resume Next then leaves the name
         ' without its directory only.
