@@ -15,9 +15,11 @@ Public Class Messenger
     Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
     Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
     Private Declare Function FindWindowEx Lib "user32" Alias "FindWindowExA" (ByVal hWnd1 As Integer, ByVal hWnd2 As Integer, ByVal lpsz1 As String, ByVal lpsz2 As String) As Integer
+    'the objects pinned by VarPtr, released by SetMusicInfo once its messages are sent
+    Private mPinned As New System.Collections.Generic.List(Of System.Runtime.InteropServices.GCHandle)
     ''' <summary>
     ''' Returns the address of o's data as an Integer, to fit the Integer lParam in the declarations
-    ''' above.
+    ''' above. o stays pinned, and so in place, until SetMusicInfo releases it.
     ''' </summary>
     Private Function VarPtr(ByVal o As Object) As Integer
         Dim GC As System.Runtime.InteropServices.GCHandle
@@ -25,7 +27,7 @@ Public Class Messenger
         GC = System.Runtime.InteropServices.GCHandle.Alloc(o, System.Runtime.InteropServices.GCHandleType.Pinned)
         'using .NET marshalling services to retrieve the address of an object
         VarPtr = GC.AddrOfPinnedObject.ToInt32
-        GC.Free()
+        mPinned.Add(GC)
     End Function
     ''' <summary>
     ''' Errors are swallowed, so showing a quote never throws to the caller. With the default format
@@ -116,13 +118,21 @@ Public Class Messenger
             .cbData = Len(sNewString) * 2
         End With
         Dim hWnd As Integer
-        Do
-            ' Passing the previous handle as hWnd2 continues the search after it, so every
-            ' matching window gets the message. The loop ends when FindWindowEx returns 0.
-            hWnd = FindWindowEx(0, hWnd, "MsnMsgrUIManager", Nothing)
-            If hWnd > 0 Then
-                SendMessage(hWnd, WM_COPYDATA, 0, VarPtr(copyQstring))
-            End If
-        Loop Until hWnd = 0
+        Try
+            Do
+                ' Passing the previous handle as hWnd2 continues the search after it, so every
+                ' matching window gets the message. The loop ends when FindWindowEx returns 0.
+                hWnd = FindWindowEx(0, hWnd, "MsnMsgrUIManager", Nothing)
+                If hWnd > 0 Then
+                    SendMessage(hWnd, WM_COPYDATA, 0, VarPtr(copyQstring))
+                End If
+            Loop Until hWnd = 0
+        Finally
+            'the string and the structures stay pinned until every window has read them
+            For Each Pinned As System.Runtime.InteropServices.GCHandle In mPinned
+                Pinned.Free()
+            Next
+            mPinned.Clear()
+        End Try
     End Sub
 End Class

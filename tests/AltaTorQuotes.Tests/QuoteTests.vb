@@ -79,6 +79,14 @@ Public Class QuoteTests
     End Sub
 
     <Fact>
+    Public Sub ReadMovesTheFirstKeptFileUpWhenTheUnnumberedOneIsGone()
+        mSettings.Save("QuoteFile", ProgramFolder("files/gone.txt"))
+        mSettings.Save("QuoteFile1", mFile)
+        mQuotes.Read("", 0)
+        Assert.Equal(mFile, mSettings.Read("QuoteFile"))
+    End Sub
+
+    <Fact>
     Public Sub FileNamesListsTheFilesFolderAndFileCountTheRegisteredFiles()
         Dim Names As List(Of String) = mQuotes.FileNames.Cast(Of String).ToList
         Names.Sort()
@@ -95,6 +103,14 @@ Public Class QuoteTests
         Assert.Equal(New String() {"first.txt", mFile}, New String() {mSettings.Read("QuoteFile"), mSettings.Read("QuoteFile1")})
         mQuotes.RebuildRegistry("QuoteFile", mFile, True)
         Assert.Equal(New String() {"first.txt", ""}, New String() {mSettings.Read("QuoteFile"), mSettings.Read("QuoteFile1")})
+    End Sub
+
+    <Fact>
+    Public Sub RebuildRegistryAddsAFileAlreadyListedWithoutAGap()
+        mSettings.Save("QuoteFile", "first.txt")
+        mSettings.Save("QuoteFile1", mFile)
+        mQuotes.RebuildRegistry("QuoteFile", mFile, False)
+        Assert.Equal(New String() {"first.txt", mFile, ""}, New String() {mSettings.Read("QuoteFile"), mSettings.Read("QuoteFile1"), mSettings.Read("QuoteFile2")})
     End Sub
 
     <Fact>

@@ -86,11 +86,11 @@ Public MustInherit Class RegistryTest
     End Function
 
     ''' <summary>
-    ''' What Outlook leaves: the AppData shell folder and a mail profile. Returns Outlook's
-    ''' signatures folder.
+    ''' What Outlook leaves: the AppData shell folder, under a folder with a dot in its name as a
+    ''' user's own folder may have, and a mail profile. Returns Outlook's signatures folder.
     ''' </summary>
     Protected Function SeedOutlook() As String
-        Dim AppData As String = Made(Path.Combine(Path.GetTempPath(), "appdata-" & Guid.NewGuid.ToString))
+        Dim AppData As String = Made(Path.Combine(Path.GetTempPath(), "john.doe-" & Guid.NewGuid.ToString))
         Seed("Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "AppData", AppData)
         Seed(COutlookProfile, Nothing, Nothing)
         Return Path.Combine(AppData, "Microsoft", "Signatures")

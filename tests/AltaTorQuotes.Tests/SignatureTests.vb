@@ -44,7 +44,7 @@ Public Class SignatureTests
         Assert.Equal(File.ReadAllText(mName & ".HTM"), mSignature.Read(SignatureType.HTM, 1, CQuote))
         Dim Rtf As String = File.ReadAllText(mName & ".RTF")
         Assert.StartsWith("{\rtf1", Rtf)
-        Assert.Contains("Hi\par Be kind" & vbCrLf & "Anon", Rtf)
+        Assert.Contains("Hi\par Be kind\par Anon", Rtf)
         Assert.Equal(Rtf, mSignature.Read(SignatureType.RTF, 1, CQuote))
     End Sub
 
@@ -100,6 +100,16 @@ Public Class SignatureTests
         mSignature.Remove(1)
         Assert.Equal(0, mSignature.Count)
         Assert.True(File.Exists(Own))
+    End Sub
+
+    <Fact>
+    Public Sub OutlooksOwnSignaturesGetTheQuoteBelowThem()
+        Dim Own As String = Created(SeedOutlook())
+        File.WriteAllText(Path.Combine(Own, "Mine.txt"), "Regards")
+        File.WriteAllText(Path.Combine(Own, "Mine.rtf"), "{\rtf1 Regards}")
+        mSignature.Add(MailerType.OUTLOOK, mHtm, mTxt, CQuote)
+        Assert.Equal("Regards" & vbCrLf & vbCrLf & "Be kind" & vbCrLf & "Anon", File.ReadAllText(Path.Combine(Own, "Mine.txt")))
+        Assert.Equal("{\rtf1 Regards\par\par Be kind\par Anon}", File.ReadAllText(Path.Combine(Own, "Mine.rtf")))
     End Sub
 
     <Fact>

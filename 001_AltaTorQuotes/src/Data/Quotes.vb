@@ -134,8 +134,9 @@ NoQuoteError:
                 Dim dataReader As New System.IO.StreamReader(DataFile)
                 fileData = dataReader.ReadToEnd
                 dataReader.Close()
-                ' Without this line break the new quote would join the last line.
-                If Not fileData.EndsWith(vbCrLf) Then
+                ' Without this line break the new quote would join the last line. An empty file
+                ' gets none, so the quote becomes line 1.
+                If fileData <> "" And Not fileData.EndsWith(vbCrLf) Then
                     fileData &= vbCrLf
                 End If
                 Dim dataWriter As New System.IO.StreamWriter(DataFile)
@@ -182,6 +183,8 @@ NoQuoteError:
                 iterator = iterator + 1
             End While
             FileClose(1)
+            ' True when a line was found at QuotePosition and dropped.
+            DeleteFromDataFile = (lineOffSet = 1)
         End Function
         Public Function FileNames() As Collection
             Dim quoteFiles As New Collection
@@ -258,7 +261,8 @@ LogExit:
                     End If
                 Else
                     If Dir(oldQuoteFiles(i)) <> "" Then
-                        settings.Save("QuoteFile" & quoteNum, oldQuoteFiles(i))
+                        ' While no file is kept yet, the first one moves up to the unnumbered key.
+                        settings.Save("QuoteFile" & IIf(quoteNum = 0, "", quoteNum), oldQuoteFiles(i))
                         quoteNum = quoteNum + 1
                     End If
                 End If
@@ -314,9 +318,10 @@ LogExit:
                     quoteNum = quoteNum + 1
                 End If
             Next
+            ' quoteNum is now the slot after the last kept file, so the new file leaves no gap.
             If Remove = False Then
-                ReDim Preserve existingFiles(totalFiles + 1)
-                existingFiles(totalFiles + 1) = CompareFile
+                ReDim Preserve existingFiles(quoteNum)
+                existingFiles(quoteNum) = CompareFile
             End If
             If settings.Read(RegistryKey) = CompareFile Then
                 settings.Delete(RegistryKey)

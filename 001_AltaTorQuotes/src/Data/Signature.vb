@@ -188,7 +188,7 @@ Public Class Signature
 
     ''' <summary>
     ''' Returns the stored template with the quote inserted, without touching any file. The quote's
-    ''' stored line-break marker becomes "&lt;BR&gt;" for HTM and CRLF otherwise.
+    ''' stored line-break marker becomes "&lt;BR&gt;" for HTM, "\par " for RTF and CRLF for TXT.
     ''' </summary>
     Public Function Read(ByVal SignatureType As eSignatureType, _
                          ByVal Index As Integer, _
@@ -201,7 +201,7 @@ Public Class Signature
                 Quote = Quote.Replace(Settings.Read("CRLF"), "<BR>")
                 Read = Settings.Read(SettingsPointer(Index), eSignatureType.HTM.ToString).Replace(HttpUtility.HtmlEncode(CInsertQuoteTag), Quote)
             Case eSignatureType.RTF
-                Quote = Quote.Replace(Settings.Read("CRLF"), vbCrLf)
+                Quote = Quote.Replace(Settings.Read("CRLF"), "\par ")
                 Read = ConvertASCII2RTF(Settings.Read(SettingsPointer(Index), eSignatureType.TXT.ToString), "tahoma", 0, 10).Replace(CInsertQuoteTag, Quote)
             Case eSignatureType.TXT
                 Quote = Quote.Replace(Settings.Read("CRLF"), vbCrLf)
@@ -318,7 +318,7 @@ Public Class Signature
                     ElseIf FileType = "txt" Then
                         SaveHelper(Sig, eSignatureType.TXT, ReadFile(Sig, eSignatureType.TXT), Quote)
                     ElseIf FileType = "rtf" Then
-                        SaveHelper(Sig, eSignatureType.RTF, ConvertASCII2RTF(ReadFile(Sig, eSignatureType.TXT), "tahoma", 0, 10), Quote)
+                        SaveHelper(Sig, eSignatureType.RTF, ReadFile(Sig, eSignatureType.RTF), Quote)
                     End If
                 End If
                 ' Remove checks this flag and leaves these files on disk.
@@ -399,12 +399,12 @@ Public Class Signature
     End Function
 
     ''' <summary>
-    ''' Returns everything after the first dot, lower-cased, e.g. "Contact.htm" gives "htm". Without
-    ''' a dot the whole string is returned, lower-cased.
+    ''' Returns everything after the last dot, lower-cased, e.g. "C:\john.doe\Contact.htm" gives
+    ''' "htm". Without a dot the whole string is returned, lower-cased.
     ''' </summary>
     Private Function FileNameExtension(ByVal SignatureNameFull As String) As String
         On Error Resume Next
-        FileNameExtension = SignatureNameFull.Remove(0, SignatureNameFull.IndexOf(".") + 1).ToLower
+        FileNameExtension = SignatureNameFull.Remove(0, SignatureNameFull.LastIndexOf(".") + 1).ToLower
     End Function
 
     ''' <summary>
@@ -433,7 +433,8 @@ Public Class Signature
             Case eSignatureType.TXT
                 StreamWriter.Write(Signature.Replace(CInsertQuoteTag, Quote.Replace(Settings.Read("CRLF"), vbCrLf)))
             Case eSignatureType.RTF
-                StreamWriter.Write(Signature.Replace(CInsertQuoteTag, Quote.Replace(Settings.Read("CRLF"), vbCrLf)))
+                ' RTF ignores raw line breaks, so the quote breaks with "\par ".
+                StreamWriter.Write(Signature.Replace(CInsertQuoteTag, Quote.Replace(Settings.Read("CRLF"), "\par ")))
         End Select
         StreamWriter.Close()
 
@@ -471,7 +472,8 @@ Public Class Signature
 
         Dim Signature As String = ""
         If System.IO.File.Exists(SignatureNameFull) Then
-            Dim StreamReader As New System.IO.StreamReader(SignatureNameFull)
+            ' Read in the system's default ANSI code page, as SaveHelper writes it.
+            Dim StreamReader As New System.IO.StreamReader(SignatureNameFull, System.Text.Encoding.Default)
             Signature = StreamReader.ReadToEnd
             Select Case Extension
                 Case eSignatureType.HTM
@@ -482,6 +484,11 @@ Public Class Signature
                     If Signature.IndexOf(CInsertQuoteTag) = -1 Then
                         ' This literal must stay equal to CInsertQuoteTag.
                         Signature &= vbCrLf & vbCrLf & "<Quote will be inserted here>"
+                    End If
+                Case eSignatureType.RTF
+                    If Signature.IndexOf(CInsertQuoteTag) = -1 Then
+                        ' The tag goes inside the RTF document, before its closing brace.
+                        Signature = Signature.Insert(Signature.LastIndexOf("}"), "\par\par " & CInsertQuoteTag)
                     End If
             End Select
             StreamReader.Close()
@@ -511,10 +518,10 @@ Public Class Signature
         lFontSizestr = lFontSize * 2
         ConvertASCII2RTF = "{\rtf1\ansi\deff0\deftab720{\fonttbl{\f0\fswiss\fprq2 " & _
                            lFont & ";}}" & "{\colortbl\red0\green0\blue0;" & lColor & ";}" & _
-                           "\deflang1033\pard\plain\f2\fs" & lFontSizestr & "\cf1 "
+                           "\deflang1033\pard\plain\f0\fs" & lFontSizestr & "\cf1 "
         ' Each CRLF in the text becomes an RTF paragraph break.
         ConvertASCII2RTF = ConvertASCII2RTF & Replace(Data, vbCrLf, "\par ") & vbCrLf
-        ConvertASCII2RTF = ConvertASCII2RTF & " \plain\f4\fs20 \tab\par }"
+        ConvertASCII2RTF = ConvertASCII2RTF & " \plain\f0\fs20 \tab\par }"
 
     End Function
 

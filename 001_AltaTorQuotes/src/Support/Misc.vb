@@ -39,10 +39,11 @@ Public Class Misc
         Try
             aProcess = New ProcessStartInfo
             aProcess.UseShellExecute = True
-            ' Recipient and subject are URL-encoded; Message goes into the URL as given.
-            aProcess.FileName = "mailto:" & HttpUtility.UrlEncode([To]) & _
-                                "?subject=" & HttpUtility.UrlEncode(Subject) & _
-                                "&body=" & Message
+            ' Recipient, subject and message are percent-encoded, spaces as "%20" and line breaks
+            ' as "%0D%0A", which is how mailto: reads them.
+            aProcess.FileName = "mailto:" & Uri.EscapeDataString([To]) & _
+                                "?subject=" & Uri.EscapeDataString(Subject) & _
+                                "&body=" & Uri.EscapeDataString(Message)
             Process.Start(aProcess)
         Catch ex As Exception
             ' The original exception is kept as the inner exception.
