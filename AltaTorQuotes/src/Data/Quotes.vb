@@ -27,7 +27,7 @@ Namespace Data
             Dim quoteFileNames As Collection
             Dim thisLine As Integer
             Dim eofCount As Integer
-            Dim quoteFile As String
+            Dim quoteLine As String
             On Error GoTo NoQuoteError
             ' Runs first so the QuoteFile settings are renumbered before a file is drawn from
             ' them.
@@ -84,9 +84,9 @@ Namespace Data
             ' 0, which matches no line.
             thisLine = 1
             While Not EOF(1)
-                quoteFile = LineInput(1)
+                quoteLine = LineInput(1)
                 If thisLine = QuotePosition Then
-                    ReadHelper = Left(quoteFile, Len(quoteFile))
+                    ReadHelper = quoteLine
                 End If
                 thisLine = thisLine + 1
             End While
@@ -115,7 +115,7 @@ NoQuoteError:
                 ' Int((N + 1) * Rnd()) gives 0 to N, so each of the N + 1 keys is equally likely,
                 ' and 0 means the unnumbered key. With N = 2 and Rnd() = 0.5, Int(1.5) = 1 selects
                 ' QuoteFile1.
-                selectedQuoteFile = Int((quoteFileCount + 1) * Rnd()) + 0
+                selectedQuoteFile = Int((quoteFileCount + 1) * Rnd())
                 If selectedQuoteFile = 0 Then
                     RandomSelectFile = settings.Read("QuoteFile")
                 Else
@@ -153,7 +153,7 @@ NoQuoteError:
             Dim lineOffSet As Integer
             Dim thisLine As Integer
             Dim eofCount As Integer
-            Dim quoteFile As String
+            Dim quoteLine As String
             Dim tempQuotes() As String
             eofCount = CalcEOF(DataFile)
             FileOpen(1, DataFile, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
@@ -162,7 +162,7 @@ NoQuoteError:
                 ' thisLine counts from 0 here, so the 1-based position is matched as QuotePosition
                 ' - 1.
                 If thisLine = QuotePosition - 1 Then
-                    quoteFile = LineInput(1)
+                    quoteLine = LineInput(1)
                     ' Lines after the removed one shift down one slot to close the gap.
                     lineOffSet = 1
                 Else
@@ -212,11 +212,11 @@ NoQuoteError:
             On Error GoTo LogExit
 
             Dim eofCount As Integer
-            Dim quoteFile As String
+            Dim quoteLine As String
 
             FileOpen(1, DataFile, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
             While Not EOF(1)
-                quoteFile = LineInput(1)
+                quoteLine = LineInput(1)
                 eofCount = eofCount + 1
             End While
             FileClose(1)
@@ -274,20 +274,20 @@ LogExit:
         ''' unnumbered QuoteFile is not counted.
         ''' </summary>
         Public Function FileCount() As Integer
-            Dim fileExists As String
+            Dim quoteFile As String
             Dim settings As New AltaTor.Quotes.Support.Settings
             Dim quoteFileCount As Integer
 
-            fileExists = settings.Read("QuoteFile")
-            If fileExists <> "" Then
+            quoteFile = settings.Read("QuoteFile")
+            If quoteFile <> "" Then
                 quoteFileCount = 0
             End If
 
             ' A non-empty seed makes the loop body run at least once.
-            fileExists = " "
-            While fileExists <> ""
-                fileExists = settings.Read("QuoteFile" & quoteFileCount + 1)
-                If fileExists <> "" Then
+            quoteFile = " "
+            While quoteFile <> ""
+                quoteFile = settings.Read("QuoteFile" & quoteFileCount + 1)
+                If quoteFile <> "" Then
                     quoteFileCount = quoteFileCount + 1
                 End If
             End While
