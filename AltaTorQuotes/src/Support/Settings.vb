@@ -47,13 +47,13 @@ Namespace Support
         Private Const REG_SZ = 1
         Private Const REG_EXPAND_SZ = 2
         Private Const ERROR_NO_MORE_ITEMS = 259
-        Private Const ERROR_SUCCES = 0
+        Private Const ERROR_SUCCESS = 0
         'Registry handle
         Private mQuotesHandle As Integer
         'Foutmelding
         Private Const CErrorOutlook As String = "Error creating Outlook signature."
         Private CSignaturesPath As String = "Signatures"
-        Private CSignaturesPath2 As String = "\Quotes\Signatures\"
+        Private CAppDataSignaturesPath As String = "\Quotes\Signatures\"
         Private Declare Function GetWindowsDirectory Lib "kernel32" Alias "GetWindowsDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer 'verkrijgt de windowsdirectory
         Private Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer 'haalt de systemdirectory op
         Private Declare Function RegOpenKey Lib "advapi32.dll" Alias "RegOpenKeyA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByRef phkResult As Integer) As Integer
@@ -72,17 +72,17 @@ Namespace Support
         End Sub
         'This function opens a certain subkey in the registry
         <System.Diagnostics.DebuggerStepThrough()> Private Function OpenRegKey(ByRef hKey As HKEYS, ByRef SectionPath As String, ByRef lHandle As Integer)
-            Dim lResult As Integer = RegOpenKey(CInt(hKey), SectionPath, lHandle)
+            Dim lResult As Integer = RegOpenKey(hKey, SectionPath, lHandle)
             ' If the key cannot be opened, it is created. The function returns True whatever the
             ' result.
-            If lResult <> ERROR_SUCCES Then lResult = RegCreateKey(CInt(hKey), SectionPath, lHandle)
+            If lResult <> ERROR_SUCCESS Then lResult = RegCreateKey(hKey, SectionPath, lHandle)
             Return True
         End Function
         'This function opens a certain subkey in the registry, but does not create a key if it doesn't exist
         Private Function OpenRegKeyWithoutCreate(ByRef hKey As HKEYS, ByRef SectionPath As String, ByRef lHandle As Integer)
-            Dim lResult As Integer = RegOpenKey(CInt(hKey), SectionPath, lHandle)
+            Dim lResult As Integer = RegOpenKey(hKey, SectionPath, lHandle)
             ' Returns Nothing when the key cannot be opened. The key is never created here.
-            If lResult = ERROR_SUCCES Then Return True
+            If lResult = ERROR_SUCCESS Then Return True
         End Function
         'This function reads the registry key name
         Public Function Read(ByVal Name As String) As String
@@ -94,7 +94,7 @@ Namespace Support
             BufferValue = New String(Chr(0), lValLen)
             'Read the registry key
             result = RegQueryValueEx(mQuotesHandle, Name, 0, REG_SZ, BufferValue, lValLen)
-            If result = 0 Then
+            If result = ERROR_SUCCESS Then
                 ' Guards Left against a negative length when the call succeeds but reports no
                 ' data.
                 If lValLen <= 0 Then
@@ -166,15 +166,15 @@ Namespace Support
         End Sub
         'This function saves a certain value in a subkey section
         Public Sub Save(ByVal SubKey As String, ByVal Name As String, ByVal Value As String)
-            Dim Settings As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Quotes\" & SubKey, True)
-            If Settings Is Nothing Then
-                Settings = Registry.CurrentUser.CreateSubKey("Software\Quotes\" & SubKey)
+            Dim QuotesKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Quotes\" & SubKey, True)
+            If QuotesKey Is Nothing Then
+                QuotesKey = Registry.CurrentUser.CreateSubKey("Software\Quotes\" & SubKey)
             End If
-            Settings.SetValue(Name, Value)
+            QuotesKey.SetValue(Name, Value)
         End Sub
         Public Sub Remove()
-            Dim Settings As RegistryKey = Registry.CurrentUser.OpenSubKey("Software", True)
-            Settings.DeleteSubKeyTree("Quotes")
+            Dim SoftwareKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software", True)
+            SoftwareKey.DeleteSubKeyTree("Quotes")
         End Sub
         Public Sub Delete(ByRef Name As String)
             Dim Result As Integer
@@ -182,10 +182,10 @@ Namespace Support
         End Sub
         'Delete a subkey of the quotes key from registry
         Public Sub Delete(ByVal SubKey As String, ByVal Index As Integer)
-            Dim Settings As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Quotes\" & SubKey, True)
-            If Settings Is Nothing = False Then
+            Dim QuotesKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Quotes\" & SubKey, True)
+            If QuotesKey Is Nothing = False Then
                 ' Index is 1-based, as in Name.
-                Settings.DeleteSubKey(Settings.GetSubKeyNames(Index - 1))
+                QuotesKey.DeleteSubKey(QuotesKey.GetSubKeyNames(Index - 1))
             End If
         End Sub
         'This function returns the path of the application
@@ -195,7 +195,7 @@ Namespace Support
         'This function sets the autostart value of Quotes
         Public Function SetQuotesOnStartup(ByRef Start As Boolean) As Boolean
             Dim QuotesHandle, lResult As Integer
-            Dim sPath, hKey As String
+            Dim sPath As String
             OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Software\Microsoft\Windows\CurrentVersion\Run", QuotesHandle)
             sPath = AppDomain.CurrentDomain.BaseDirectory & "quotes.exe"
             If Start Then
@@ -205,11 +205,10 @@ Namespace Support
                 RegDeleteValue(QuotesHandle, sPath)
             End If
             ' lResult is only assigned when enabling, so removing always reports True.
-            If lResult = 0 Then Return True
+            If lResult = ERROR_SUCCESS Then Return True
         End Function
         Public ReadOnly Property OutlookSignaturePath() As String
             Get
-                Dim hSkey As String
                 Dim iValLen, iResult, iHandle As Integer
                 Dim sValue, sBuffer As String
                 OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", iHandle)
@@ -225,10 +224,10 @@ Namespace Support
             Get
                 ' The folder is created on first access, so callers can write into the returned
                 ' path directly.
-                If Not Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & CSignaturesPath2) Then
-                    Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & CSignaturesPath2)
+                If Not Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & CAppDataSignaturesPath) Then
+                    Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & CAppDataSignaturesPath)
                 End If
-                Return Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & CSignaturesPath2
+                Return Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & CAppDataSignaturesPath
             End Get
         End Property
         Public ReadOnly Property OutlookSignatures() As Collection
@@ -251,7 +250,7 @@ Namespace Support
         End Property
         'This function saves the path of a certain signature-file
         Public Function SetOutlookSignature(ByRef Filename As String)
-            Dim Lresult, sValueLen, iHandle As Integer
+            Dim Lresult, iIndex, iHandle As Integer
             Dim slen As Integer = 2000
             Dim sSubKey As String = New String(Chr(0), slen)
             Dim bStop As Boolean
@@ -259,11 +258,11 @@ Namespace Support
             ' iHandle stays 0 when the Profiles key could not be opened, so nothing is written.
             If iHandle Then
                 Do While Not bStop
-                    ' sValueLen is the enumeration index starting at 0. The returned name is
-                    ' null-terminated in the reused buffer and is cut at the first Chr(0).
-                    Lresult = RegEnumKey(iHandle, sValueLen, sSubKey, slen)
+                    ' The index starts at 0. The returned name is null-terminated in the reused
+                    ' buffer and is cut at the first Chr(0).
+                    Lresult = RegEnumKey(iHandle, iIndex, sSubKey, slen)
                     If Lresult <> ERROR_NO_MORE_ITEMS Then
-                        sValueLen = sValueLen + 1
+                        iIndex = iIndex + 1
                         ' mQuotesHandle is pointed at each profile's subkey so that the Save call
                         ' below writes there instead of under software\Quotes.
                         OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Software\Microsoft\Windows NT\CurrentVersion\Windows Messaging Subsystem\Profiles\" & Left(sSubKey, InStr(1, sSubKey, Chr(0)) - 1) & "\0a0d020000000000c000000000000046", mQuotesHandle)
@@ -303,14 +302,13 @@ Namespace Support
                 ' so that the OpenSubKey call on the same path below returns a key.
                 DefaultSig = "00000000"
                 Save("Default Signature", DefaultSig)
-                Lresult = RegCreateKey(-2147483647, "Identities\" & Identity & "\Software\Microsoft\Outlook Express\5.0\signatures\" & DefaultSig, mQuotesHandle)
+                Lresult = RegCreateKey(HKEYS.HKEY_CURRENT_USER, "Identities\" & Identity & "\Software\Microsoft\Outlook Express\5.0\signatures\" & DefaultSig, mQuotesHandle)
             End If
             KeySignature = Registry.CurrentUser.OpenSubKey("Identities\" & Identity & "\Software\Microsoft\Outlook Express\5.0\signatures\" & DefaultSig, True)
             KeySignature.SetValue("file", Filename)
             KeySignature.SetValue("name", "Quotes signature")
             KeySignature.SetValue("text", "")
-            ' Convert.ToInt32 makes SetValue store a DWORD rather than a string.
-            KeySignature.SetValue("type", Convert.ToInt32(2))
+            KeySignature.SetValue("type", 2)
             ' Restore mQuotesHandle to software\Quotes after it was used for the Outlook Express
             ' keys.
             OpenRegKey(HKEYS.HKEY_CURRENT_USER, "software\Quotes", mQuotesHandle)
@@ -339,7 +337,7 @@ Namespace Support
             ' Remove(0, 2) drops the drive letter and colon, so "C:\Sig\q.txt" becomes
             ' "[ProfD]../../../../../../Sig/q.txt".
             Dim RelSearchString As String = "[ProfD]../../../../../.." & SignatureFile.Replace("\", "/").Remove(0, 2)
-            Dim NewIdentity As Boolean
+            Dim IdentityFound As Boolean
             If File.Exists(Profile & "user.js") Then
                 Reader = New StreamReader(Profile & "user.js")
                 Contents = Strings.Split(Reader.ReadToEnd, vbCrLf)
@@ -351,7 +349,7 @@ Namespace Support
                         Contents(Pos) = "user_pref(" & Chr(34) & "mail.identity.id1.sig_file-rel" & Chr(34) & ", " & Chr(34) & RelSearchString & Chr(34) & ");"
                         ' Only a sig_file-rel line marks the identity as present; when one is
                         ' found, nothing is appended below.
-                        NewIdentity = True
+                        IdentityFound = True
                     ElseIf Line.IndexOf("mail.identity.id1.sig_file") >= 0 Then
                         Contents(Pos) = "user_pref(" & Chr(34) & "mail.identity.id1.sig_file" & Chr(34) & ", " & Chr(34) & SearchString & Chr(34) & ");"
                     End If
@@ -359,13 +357,13 @@ Namespace Support
                 Next Line
                 ' Pos now equals the number of lines read, so three slots are added at indexes Pos
                 ' to Pos + 2. For example, 5 lines gives indexes 0 to 7.
-                If Not NewIdentity Then ReDim Preserve Contents(Pos + 2)
+                If Not IdentityFound Then ReDim Preserve Contents(Pos + 2)
             Else
                 ' No user.js yet: make room for exactly the three lines written below, starting at
                 ' Pos = 0.
                 ReDim Contents(2)
             End If
-            If Not NewIdentity Then
+            If Not IdentityFound Then
                 Contents(Pos) = "user_pref(" & Chr(34) & "mail.identity.id1.attach_signature" & Chr(34) & ", true);"
                 Pos += 1
                 Contents(Pos) = "user_pref(" & Chr(34) & "mail.identity.id1.sig_file" & Chr(34) & ", " & Chr(34) & SearchString & Chr(34) & ");"
@@ -411,11 +409,11 @@ Namespace Support
                 End If
             End If
         End Sub
-        Private Function SetStandardValue(ByRef QuotesKey As String) As String
+        Private Function SetStandardValue(ByRef Name As String) As String
             Dim Value As String
             ' Names are matched case-insensitively, but the default is saved under the caller's
             ' own spelling.
-            Select Case LCase(QuotesKey)
+            Select Case LCase(Name)
                 Case "quotefile"
                     ' The wisdom.txt default applies only when no browsed file is stored. That
                     ' Read falls back here with an unknown name and gets "", so there is no
@@ -459,7 +457,7 @@ Namespace Support
                     Value = "false"
             End Select
             ' Empty defaults, such as password, are returned but not stored.
-            If Value <> "" Then Save(QuotesKey, Value)
+            If Value <> "" Then Save(Name, Value)
             Return Value
         End Function
     End Class
