@@ -12,7 +12,6 @@ Public Class Signature
 
     ''' <summary>
     ''' TXT and RTF templates hold this text as is, HTM templates hold its HTML-encoded form.
-    ''' ReadFile repeats the literal, so change both together.
     ''' </summary>
     Public Const CInsertQuoteTag = "<Quote will be inserted here>"
     Private Const SORRY_NOQUOTE = "Sorry no quote today. Visit AltaTor.example."
@@ -482,8 +481,7 @@ Public Class Signature
                     End If
                 Case eSignatureType.TXT
                     If Signature.IndexOf(CInsertQuoteTag) = -1 Then
-                        ' This literal must stay equal to CInsertQuoteTag.
-                        Signature &= vbCrLf & vbCrLf & "<Quote will be inserted here>"
+                        Signature &= vbCrLf & vbCrLf & CInsertQuoteTag
                     End If
                 Case eSignatureType.RTF
                     If Signature.IndexOf(CInsertQuoteTag) = -1 Then
@@ -513,7 +511,7 @@ Public Class Signature
         Dim lFontSizestr As String
         ' lFontColor is read as &HBBGGRR, so &HFF gives red 255, green 0, blue 0. The colour
         ' becomes colour-table entry 1, which \cf1 selects.
-        lColor = "\red" & Int(CDbl("&H" & Right(lColor, 2))) & "\green" & Int(CDbl("&H" & Mid(lColor, 3, 2))) & "\blue" & Int(CDbl("&H" & Left(lColor, 2)))
+        lColor = "\red" & CInt("&H" & Right(lColor, 2)) & "\green" & CInt("&H" & Mid(lColor, 3, 2)) & "\blue" & CInt("&H" & Left(lColor, 2))
         ' RTF counts font size in half-points, so 10 becomes \fs20.
         lFontSizestr = lFontSize * 2
         ConvertASCII2RTF = "{\rtf1\ansi\deff0\deftab720{\fonttbl{\f0\fswiss\fprq2 " & _
