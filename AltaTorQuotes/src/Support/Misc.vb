@@ -21,11 +21,10 @@ Public Class Misc
         Dim Settings As Settings = New Settings
         ' Empty strings, not Nothing: Mono's marshalling of a Declare's String fails on Nothing.
         retVal = ShellExecute(0, "open", PathName, "", "", SW_SHOW)
-        ' Return values below 32 are treated as failure and reported in an information box (style
-        ' 64) that names PathName.
+        ' Return values below 32 are treated as failure and reported in an information box that
+        ' names PathName.
         If retVal < 32 Then
-            Dim Dummy As Integer
-            Dummy = MsgBox(ErrorString1 & vbNewLine & ErrorString2 & PathName, 64)
+            MsgBox(ErrorString1 & vbNewLine & ErrorString2 & PathName, MsgBoxStyle.Information)
         End If
 
     End Sub
