@@ -48,7 +48,7 @@ Imports AltaTor.Quotes.Data
         Dim settings As New Settings
         Dim signature As New Data.Signature
         Dim html As String
-        Dim plained As String
+        Dim plain As String
         Dim sExeFullName As String
         Try
             ' A parameter the setup did not pass comes back as Nothing, which never equals
@@ -84,17 +84,17 @@ Imports AltaTor.Quotes.Data
 
             ' The placeholder is HTML-encoded so its angle brackets show as text in the HTML
             ' signature; the plain version keeps them raw.
-            html = "<FONT face=tahoma size=2>Change signature<BR><BR>" & HttpUtility.HtmlEncode("<Quote will be inserted here>") & "<BR></FONT>"
-            plained = "Change signature" & vbCrLf & vbCrLf & "<Quote will be inserted here>"
+            html = "<FONT face=tahoma size=2>Change signature<BR><BR>" & HttpUtility.HtmlEncode(Data.Signature.CInsertQuoteTag) & "<BR></FONT>"
+            plain = "Change signature" & vbCrLf & vbCrLf & Data.Signature.CInsertQuoteTag
             Dim outlook As Boolean
             outlook = (Context.Parameters("Outlook") = "1")
             If outlook Then
-                signature.Add(Data.Signature.eMailerType.OUTLOOK, html, plained, "")
+                signature.Add(Data.Signature.eMailerType.OUTLOOK, html, plain, "")
             End If
             Dim outlookexpress As Boolean
             outlookexpress = (Context.Parameters("OutlookExpress") = "1")
             If outlookexpress Then
-                signature.Add(Data.Signature.eMailerType.OUTLOOKEXPRESS, html, plained, "")
+                signature.Add(Data.Signature.eMailerType.OUTLOOKEXPRESS, html, plain, "")
             End If
         Catch ex As Exception
             ' Errors are only shown, so a failure here never stops the install.
