@@ -3,7 +3,7 @@ Imports AltaTor.Quotes.Support
 Imports Xunit
 
 ''' <summary>
-''' Jobs 18 and 19: the Installer after install and after uninstall, started as the setup starts it.
+''' The Installer after install and after uninstall, started as the setup starts it.
 ''' </summary>
 Public Class InstallerTests
     Inherits RegistryTest

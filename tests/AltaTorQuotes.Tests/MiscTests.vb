@@ -3,7 +3,7 @@ Imports AltaTor.Quotes.Support
 Imports Xunit
 
 ''' <summary>
-''' Jobs 15, 16 and 17: starting a program, composing a mail and the messenger status.
+''' Starting a program, composing a mail and the messenger status.
 ''' </summary>
 Public Class MiscTests
     Inherits RegistryTest

@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 
 ''' <summary>
-''' Jobs 3 and 4: adding and deleting quotes in a quote file, which needs no settings.
+''' Adding and deleting quotes in a quote file, which needs no settings.
 ''' </summary>
 Public Class QuoteFileTests
     Implements IDisposable

@@ -3,7 +3,7 @@ Imports AltaTor.Quotes.Support
 Imports Xunit
 
 ''' <summary>
-''' Jobs 1, 2, 5 and 6: reading quotes by the Order setting, picking a registered quote file,
+''' Reading quotes by the Order setting, picking a registered quote file,
 ''' listing the quote files and keeping the numbered QuoteFile settings.
 ''' </summary>
 Public Class QuoteTests

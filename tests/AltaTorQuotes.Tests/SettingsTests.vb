@@ -2,7 +2,7 @@ Imports AltaTor.Quotes.Support
 Imports Xunit
 
 ''' <summary>
-''' Jobs 13 and 14: the settings under Software\Quotes and the Run value.
+''' The settings under Software\Quotes and the Run value.
 ''' </summary>
 Public Class SettingsTests
     Inherits RegistryTest

@@ -5,7 +5,7 @@ Imports MailerType = AltaTor.Quotes.Data.Signature.eMailerType
 Imports Xunit
 
 ''' <summary>
-''' Jobs 7 to 12: making, reading, changing and removing signatures, and the three mail programs.
+''' Making, reading, changing and removing signatures, and the three mail programs.
 ''' </summary>
 Public Class SignatureTests
     Inherits RegistryTest
