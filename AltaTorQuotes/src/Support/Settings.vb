@@ -194,15 +194,15 @@ Namespace Support
         End Function
         'This function sets the autostart value of Quotes
         Public Function SetQuotesOnStartup(ByRef Start As Boolean) As Boolean
-            Dim QuotesHandle, lResult As Integer
+            Dim RunHandle, lResult As Integer
             Dim sPath As String
-            OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Software\Microsoft\Windows\CurrentVersion\Run", QuotesHandle)
+            OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Software\Microsoft\Windows\CurrentVersion\Run", RunHandle)
             sPath = AppDomain.CurrentDomain.BaseDirectory & "quotes.exe"
             If Start Then
                 'Save autostart
-                lResult = RegSetValueEx(QuotesHandle, sPath, 0, REG_SZ, sPath, Len(sPath))
+                lResult = RegSetValueEx(RunHandle, sPath, 0, REG_SZ, sPath, Len(sPath))
             Else
-                RegDeleteValue(QuotesHandle, sPath)
+                RegDeleteValue(RunHandle, sPath)
             End If
             ' lResult is only assigned when enabling, so removing always reports True.
             If lResult = ERROR_SUCCESS Then Return True
@@ -281,6 +281,7 @@ Namespace Support
             Dim slen As Integer = 2000
             Dim sSubKey As String = New String(Chr(0), slen)
             Dim Lresult As Integer
+            Dim Identity As String
             Dim DefaultSig As String
             Dim KeySignature As RegistryKey
 
@@ -288,14 +289,12 @@ Namespace Support
             ' ID" has no default in SetStandardValue, so a missing value reads as "" and nothing
             ' is saved.
             OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Identities", mQuotesHandle)
-            DefaultSig = Read("Default User ID")
+            Identity = Read("Default User ID")
 
             Dim NewHandle As Integer
-            OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Identities\" & DefaultSig & "\Software\Microsoft\Outlook Express\5.0", NewHandle)
+            OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Identities\" & Identity & "\Software\Microsoft\Outlook Express\5.0", NewHandle)
             Lresult = RegSetValueEx(NewHandle, "Signature Flags", 0, REG_DWORD, Chr(1), 4)
-            OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Identities\" & DefaultSig & "\Software\Microsoft\Outlook Express\5.0\signatures", mQuotesHandle)
-            ' The identity is kept apart, because DefaultSig now takes the signature's number.
-            Dim Identity As String = DefaultSig
+            OpenRegKeyWithoutCreate(HKEYS.HKEY_CURRENT_USER, "Identities\" & Identity & "\Software\Microsoft\Outlook Express\5.0\signatures", mQuotesHandle)
             DefaultSig = Read("Default Signature")
             If DefaultSig = "" Then
                 ' Without a default signature, "00000000" is used and stored. Its key is created
